@@ -62,7 +62,7 @@ Public Class progress
 
 	Private Sub Button6_Click(sender As Object, e As EventArgs) Handles b1.Click
 		' root is joined without a separator, so it must end with a backslash.
-		Dim file As String = root & "score.txt"
+		Dim file As String = root & "Score.txt"
 		Shell("notepad.exe """ & file & """", AppWinStyle.NormalFocus)
 	End Sub
 
