@@ -137,16 +137,17 @@ Module Module1
             If files(i) Is Nothing Then Exit For
             Dim targetFile = files(i).Replace(SrcFolder, "") '要寫入的檔案路徑
             targetFile = TargetFolder & targetFile.Replace("." & eExtension, "." & dExtension) '寫入檔案為原副檔名去掉最後的底線
+            If File.Exists(targetFile) Then File.Delete(targetFile) '存在則刪除
             Dim Reader As New FileStream(files(i), FileMode.Open, FileAccess.Read)
             Dim FReader As New BinaryReader(Reader)
             Dim Writer As New FileStream(targetFile, FileMode.CreateNew)
             Dim FWriter As New BinaryWriter(Writer)
             Dim B As Byte, VByte As Byte, RNB As Byte
             FReader.BaseStream.Position = 0 '讀取檔的第一個byte
-            VByte = FReader.ReadByte
-            RNB = FReader.ReadByte '讀取第二個byte資料
-            FWriter.Write(VByte Xor RNB) '第一個byte還原
             Try
+                VByte = FReader.ReadByte
+                RNB = FReader.ReadByte '讀取第二個byte資料
+                FWriter.Write(VByte Xor RNB) '第一個byte還原
                 While True
                     VByte = FReader.ReadByte
                     B = VByte Xor RNB
@@ -179,6 +180,7 @@ Module Module1
         id = pg.set_data("檢查核分檔是否存在", "開始檢查", 0, True)
         If Not File.Exists(tmpARGs.Std_ANSFile2) Then
             pg.set_data("檢查核分檔是否存在", "核分檔不存在", id, False)
+            Throw New FileNotFoundException("核分檔不存在", tmpARGs.Std_ANSFile2)
         Else
             pg.set_data("檢查核分檔是否存在", "完成", id, False)
             Dim tmpANS As New anw
@@ -238,6 +240,7 @@ Module Module1
                         Case "N"
                             tmpANS.SrcFile = tmpARGs.Std_ANSFile2
                             tmpARGs.strFile = tmpANS.files
+                            tmpARGs._strFile = tmpARGs.strFile
                             If tmpARGs.strFile.IndexOf("pptx") > 0 Then tmpARGs._strFile = tmpARGs.strFile.Replace("pptx", "ppt_")
                             If tmpARGs.strFile.IndexOf("potx") > 0 Then tmpARGs._strFile = tmpARGs._strFile.Replace("potx", "pot_")
                             If tmpARGs.strFile.IndexOf("thmx") > 0 Then tmpARGs._strFile = tmpARGs._strFile.Replace("thmx", "thm_")
@@ -274,7 +277,7 @@ Module Module1
                 id = pg.set_data("檢查標準答案檔是否存在", "開始檢查", 0, True)
                 If Not File.Exists(tmpFile & "\" & files(i)) Then
                     pg.set_data("檢查核分檔是否存在", "標準答案檔不存在", id, False)
-                    Exit Sub
+                    Throw New FileNotFoundException("標準答案檔不存在", tmpFile & "\" & files(i))
                 End If
             Next
             pg.set_data("檢查核分檔是否存在", "完成", id, False)
@@ -370,7 +373,7 @@ Module Module1
             Cursor.Current = Cursors.Default
         Catch ex As Exception
             MessageBox.Show(ex.Message)
-            WriteErrorLog(tmpARGs, strCommand, ex)
+            Throw
         End Try
     End Sub
 
@@ -379,7 +382,7 @@ Module Module1
         Dim strExtendion As String
         Dim strSTD_ANSFile As String
 
-        If Right(tmpSTDAnsFilePath.Trim, 1) = "\" Then tmpSTDAnsFilePath = tmpSTDAnsFilePath.Trim.Substring(0, tmpSTDAnsFilePath.Length - 1)
+        If Right(tmpSTDAnsFilePath.Trim, 1) = "\" Then tmpSTDAnsFilePath = tmpSTDAnsFilePath.Trim.Substring(0, tmpSTDAnsFilePath.Trim.Length - 1)
 
         strSplit = tmpSTDAnsFilePath.Split("\")
 

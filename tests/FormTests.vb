@@ -22,11 +22,25 @@ Public Class FormTests
         Using CloseFormsSoon()
             Module1.EnCoderFiles("EXA", "xlsx", dir, "EXA01.xlsx", dir, False)
             Module1.DeCoderFiles("EXA", "xls_", "xlsx", dir, "", dir & "out/", True)
+            Module1.DeCoderFiles("EXA", "xls_", "xlsx", dir, "", dir & "out/", True)
         End Using
         Dim coded() As Byte = File.ReadAllBytes(dir & "EXA01.xls_")
         Assert.Equal(data.Length + 1, coded.Length)
         Assert.InRange(coded(1), 3, 253)
         Assert.Equal(data, File.ReadAllBytes(dir & "out/EXA01.xlsx"))
+    End Sub
+
+    <Fact>
+    Public Sub MainSavesNoScoreWhenScoringFails()
+        Dim stu As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(stu)
+        GetType(Module1).GetField("strCommand", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing,
+            "N|S005|Student|EXCEL 2013|1|-|" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "samples", "std") & "\EXA01|" & stu & "|01 Sales|ClassA")
+        Using CloseFormsSoon()
+            Module1.Main()
+        End Using
+        Assert.False(File.Exists(Path.Combine(stu, "Score.txt")))
+        Assert.Contains("錯誤類型:System.IO.FileNotFoundException", File.ReadAllText(Path.Combine(Application.StartupPath, Date.Today.ToString("yyyyMMdd_") & "S005.log")))
     End Sub
 
     <Fact>

@@ -22,6 +22,7 @@ Public Class ProgramRunTests
     <InlineData("EXCEL 2013", "EXA01", "本題原始配分:60，實得總分為40", "EXA01.xlsx Sheet1!B2")>
     <InlineData("WORD2013", "WPA01", "本題原始配分:40，實得總分為30", "WPA01.docx 2")>
     <InlineData("POWERPOINT 2013", "PPA01", "本題原始配分:25，實得總分為15", "PPA01.pptx 2")>
+    <InlineData("POWERPOINT2013", "PPB01", "本題原始配分:5，實得總分為0", "PPA01.thmx 1")>
     Public Sub PracticeRunWritesScoreTxtAndWrongItems(subject As String, question As String, totals As String, wrong As String)
         Dim score As String = Run("N|S001|Student|" & subject & "|1|-|{s}\std\" & question & "|{s}\stu|01 Sales|ClassA", "samples/stu/Score.txt")
         Assert.Contains(totals, score)
@@ -34,9 +35,10 @@ Public Class ProgramRunTests
         Assert.Contains("本題原始配分:60，實得總分為40，經配分調整後實得總分為67", log)
     End Sub
 
-    <Fact>
-    Public Sub BrokenCommandLineWritesErrorLog()
-        Dim log As String = Run("Y|S003|Student|EXCEL2013|1|3|{s}\std\EXA01|{s}\stu|abc|P01|E009", today & "S003_E009.log")
-        Assert.Contains("錯誤類型:System.InvalidCastException", log)
+    <Theory>
+    <InlineData("Y|S003|Student|EXCEL2013|1|3|{s}\std\EXA01|{s}\stu|abc|P01|E009", "S003_E009.log", "錯誤類型:System.InvalidCastException")>
+    <InlineData("N|S004|Student|EXCEL2013|1|-|{s}\std\XXA01|{s}\stu|01 Sales|ClassA", "S004.log", "錯誤訊息:核分檔不存在")>
+    Public Sub BrokenInputWritesErrorLog(line As String, logFile As String, message As String)
+        Assert.Contains(message, Run(line, today & logFile))
     End Sub
 End Class
