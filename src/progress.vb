@@ -60,17 +60,17 @@ Public Class progress
 
 	End Function
 
-	Private Sub Button6_Click(sender As Object, e As EventArgs) Handles b1.Click
+	Private Sub b1_Click(sender As Object, e As EventArgs) Handles b1.Click
 		' root is joined without a separator, so it must end with a backslash.
 		Dim file As String = root & "Score.txt"
 		Shell("notepad.exe """ & file & """", AppWinStyle.NormalFocus)
 	End Sub
 
-	Private Sub Button2_Click(sender As Object, e As EventArgs) Handles b3.Click
+	Private Sub b3_Click(sender As Object, e As EventArgs) Handles b3.Click
 		Me.Close()
 	End Sub
 
-	Private Sub Button7_Click(sender As Object, e As EventArgs) Handles b2.Click
+	Private Sub b2_Click(sender As Object, e As EventArgs) Handles b2.Click
 		Shell("notepad.exe """ & Application.StartupPath & "\wolog.log""", AppWinStyle.NormalFocus)
 	End Sub
 
