@@ -163,8 +163,8 @@ Module Module1
     End Sub
 
     Private Sub DeCodeANSFile(ByRef tmpARGs As ExamLibINFO)
-        Dim file11 As String
-        Dim file22() As String
+        Dim ansFilePath As String
+        Dim ansFileParts() As String
         pg = New eProcess
         Select Case tmpARGs.ExamType
             Case "N"
@@ -194,9 +194,9 @@ Module Module1
                             tmpARGs._strFile = tmpARGs.strFile.Replace("xlsx", "xls_")
                             files = tmpARGs._strFile.Split(",")
                         Case Else
-                            file11 = stcExamLibScore.Std_ANSFile1.Replace("xls_", "xlsx")
-                            file22 = file11.Split("\")
-                            tmpARGs.strFile = file22(file22.Length - 1)
+                            ansFilePath = stcExamLibScore.Std_ANSFile1.Replace("xls_", "xlsx")
+                            ansFileParts = ansFilePath.Split("\")
+                            tmpARGs.strFile = ansFileParts(ansFileParts.Length - 1)
                             tmpARGs._strFile = tmpARGs.strFile.Replace("xlsx", "xls_")
                             files = tmpARGs._strFile.Split(",")
                     End Select
@@ -211,9 +211,9 @@ Module Module1
                             files = tmpARGs._strFile.Split(",")
                         Case Else
                             If tmpANS.files.Split(",").Length = 1 Then
-                                file11 = stcExamLibScore.Std_ANSFile1.Replace("doc_", "docx")
-                                file22 = file11.Split("\")
-                                tmpARGs.strFile = file22(file22.Length - 1)
+                                ansFilePath = stcExamLibScore.Std_ANSFile1.Replace("doc_", "docx")
+                                ansFileParts = ansFilePath.Split("\")
+                                tmpARGs.strFile = ansFileParts(ansFileParts.Length - 1)
                                 tmpARGs._strFile = tmpARGs.strFile.Replace("docx", "doc_")
                                 files = tmpARGs._strFile.Split(",")
                             Else
@@ -246,10 +246,10 @@ Module Module1
                             If tmpARGs.strFile.IndexOf("thmx") > 0 Then tmpARGs._strFile = tmpARGs._strFile.Replace("thmx", "thm_")
                             files = tmpARGs._strFile.Split(",")
                         Case Else
-                            If stcExamLibScore.Std_ANSFile1.IndexOf("ppt_") > 0 Then file11 = stcExamLibScore.Std_ANSFile1.Replace("ppt_", "pptx") : file22 = file11.Split("\")
-                            If stcExamLibScore.Std_ANSFile1.IndexOf("pot_") > 0 Then file11 = stcExamLibScore.Std_ANSFile1.Replace("pot_", "potx") : file22 = file11.Split("\")
-                            If stcExamLibScore.Std_ANSFile1.IndexOf("thm_") > 0 Then file11 = stcExamLibScore.Std_ANSFile1.Replace("thm_", "thmx") : file22 = file11.Split("\")
-                            tmpARGs.strFile = file22(file22.Length - 1)
+                            If stcExamLibScore.Std_ANSFile1.IndexOf("ppt_") > 0 Then ansFilePath = stcExamLibScore.Std_ANSFile1.Replace("ppt_", "pptx") : ansFileParts = ansFilePath.Split("\")
+                            If stcExamLibScore.Std_ANSFile1.IndexOf("pot_") > 0 Then ansFilePath = stcExamLibScore.Std_ANSFile1.Replace("pot_", "potx") : ansFileParts = ansFilePath.Split("\")
+                            If stcExamLibScore.Std_ANSFile1.IndexOf("thm_") > 0 Then ansFilePath = stcExamLibScore.Std_ANSFile1.Replace("thm_", "thmx") : ansFileParts = ansFilePath.Split("\")
+                            tmpARGs.strFile = ansFileParts(ansFileParts.Length - 1)
                             If tmpARGs.strFile.IndexOf("pptx") > 0 Then tmpARGs._strFile = tmpARGs.strFile.Replace("pptx", "ppt_")
                             If tmpARGs.strFile.IndexOf("potx") > 0 Then tmpARGs._strFile = tmpARGs.strFile.Replace("potx", "pot_")
                             If tmpARGs.strFile.IndexOf("thmx") > 0 Then tmpARGs._strFile = tmpARGs.strFile.Replace("thmx", "thm_")
@@ -264,9 +264,9 @@ Module Module1
                             tmpARGs._strFile = tmpARGs.strFile.Replace("accdb", "accd_")
                             files = tmpARGs._strFile.Split(",")
                         Case Else
-                            file11 = stcExamLibScore.Std_ANSFile1.Replace("accd_", "accdb")
-                            file22 = file11.Split("\")
-                            tmpARGs.strFile = file22(file22.Length - 1)
+                            ansFilePath = stcExamLibScore.Std_ANSFile1.Replace("accd_", "accdb")
+                            ansFileParts = ansFilePath.Split("\")
+                            tmpARGs.strFile = ansFileParts(ansFileParts.Length - 1)
                             tmpARGs._strFile = tmpARGs.strFile.Replace("accdb", "accd_")
                             files = tmpARGs._strFile.Split(",")
                     End Select
@@ -285,10 +285,8 @@ Module Module1
     End Sub
 
     Private Sub GetScore(ByRef tmpARGs As ExamLibINFO)
-        Dim Presentation As String = ""
-        Presentation = Application.StartupPath
         Try
-            pg.root = Presentation
+            pg.root = Application.StartupPath
             Select Case tmpARGs.SubjectName.ToUpper
                 Case "EXCEL 2013", "EXCEL2013"
                     Dim core_excel As New BELSARIOScore.CSFEXCEL2013
