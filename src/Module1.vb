@@ -271,9 +271,8 @@ Module Module1
                             files = tmpARGs._strFile.Split(",")
                     End Select
             End Select
-            For i As Integer = 0 To files.Length - 1 Step 1
-                Dim tmpFile_P As New FileInfo(tmpARGs.Std_ANSFile1)
-                Dim tmpFile As String = tmpFile_P.Directory.FullName
+            For i As Integer = 0 To files.Length - 1
+                Dim tmpFile As String = New FileInfo(tmpARGs.Std_ANSFile1).Directory.FullName
                 id = pg.set_data("檢查標準答案檔是否存在", "開始檢查", 0, True)
                 If Not File.Exists(tmpFile & "\" & files(i)) Then
                     pg.set_data("檢查核分檔是否存在", "標準答案檔不存在", id, False)
@@ -413,25 +412,25 @@ Module Module1
         Dim tmpARG() As String
 
         tmpARG = tmpCommand.Split("|")
-        stcExamLibScore.PersonalID = tmpARG(1).ToString
-        stcExamLibScore.NameChi = tmpARG(2).ToString
-        stcExamLibScore.ExamType = tmpARG(0).ToString.ToUpper
-        stcExamLibScore.SubjectName = tmpARG(3).ToString.ToUpper
-        stcExamLibScore.ClassNo = tmpARG(4).ToString
-        stcExamLibScore.ClassName = tmpARG(9).ToString
-        stcExamLibScore.ExamLibName = tmpARG(8).ToString
+        stcExamLibScore.PersonalID = tmpARG(1)
+        stcExamLibScore.NameChi = tmpARG(2)
+        stcExamLibScore.ExamType = tmpARG(0).ToUpper
+        stcExamLibScore.SubjectName = tmpARG(3).ToUpper
+        stcExamLibScore.ClassNo = tmpARG(4)
+        stcExamLibScore.ClassName = tmpARG(9)
+        stcExamLibScore.ExamLibName = tmpARG(8)
         Select Case stcExamLibScore.ExamType
             Case "Y"
-                stcExamLibScore.ExamLibNo = tmpARG(5).ToString
+                stcExamLibScore.ExamLibNo = tmpARG(5)
             Case "N"
-                stcExamLibScore.ExamLibNo = stcExamLibScore.ExamLibName.Split(" ")(0).ToString
+                stcExamLibScore.ExamLibNo = stcExamLibScore.ExamLibName.Split(" ")(0)
         End Select
-        stcExamLibScore.Std_ANSFile1 = GetSTDAnsFileName(tmpARG(6).ToString, 1)
-        stcExamLibScore.Std_ANSFile2 = GetSTDAnsFileName(tmpARG(6).ToString, 2)
+        stcExamLibScore.Std_ANSFile1 = GetSTDAnsFileName(tmpARG(6), 1)
+        stcExamLibScore.Std_ANSFile2 = GetSTDAnsFileName(tmpARG(6), 2)
         If Right(tmpARG(7).Trim, 1) = "\" Then
-            stcExamLibScore.Stu_ANSFile = tmpARG(7).ToString
+            stcExamLibScore.Stu_ANSFile = tmpARG(7)
         Else
-            stcExamLibScore.Stu_ANSFile = tmpARG(7).ToString & "\"
+            stcExamLibScore.Stu_ANSFile = tmpARG(7) & "\"
         End If
 
         Select Case stcExamLibScore.SubjectName.ToUpper
@@ -445,9 +444,9 @@ Module Module1
                 stcExamLibScore.SubjectName = "ACCESS 2013"
         End Select
         If stcExamLibScore.ExamType.ToUpper = "Y" Then
-            stcExamLibScore.ExamPlaceNo = tmpARG(9).ToString
-            stcExamLibScore.ExamNo = tmpARG(10).ToString
-            stcExamLibScore.ScoreconfigurationForExam = CSng(tmpARG(8).ToString)
+            stcExamLibScore.ExamPlaceNo = tmpARG(9)
+            stcExamLibScore.ExamNo = tmpARG(10)
+            stcExamLibScore.ScoreconfigurationForExam = CSng(tmpARG(8))
         End If
     End Sub
 
@@ -500,10 +499,10 @@ Module Module1
             strWtire = New StreamWriter(Application.StartupPath & "\" & strLogFile, True, System.Text.Encoding.Default)
             strWtire.WriteLine("本次評分題號：" & tmpARGs.SubjectName & " 第 " & tmpARGs.ExamLibNo & "  題")
             strWtire.WriteLine("評分日期:" & Date.Today.ToString("yyyy/MM/dd"))
-            strWtire.WriteLine("錯誤訊息:" & tmpEX.Message.ToString)
+            strWtire.WriteLine("錯誤訊息:" & tmpEX.Message)
             strWtire.WriteLine("錯誤物件:" & tmpEX.Source.ToString)
             strWtire.WriteLine("錯誤類型:" & tmpEX.GetType.ToString)
-            strWtire.WriteLine("參考資料:" & tmpCommand.ToString)
+            strWtire.WriteLine("參考資料:" & tmpCommand)
             strWtire.WriteLine("進階錯誤訊息:")
             strWtire.WriteLine(tmpEX.StackTrace.ToString)
             strWtire.WriteLine("")
@@ -545,7 +544,6 @@ Module Module1
     ''' <remarks></remarks>
     Private Sub KillOfficeProcess(ByVal tmpARGs As ExamLibINFO)
         Dim eList() As Process
-        Dim eListID() As Integer
         Select Case tmpARGs.SubjectName
             Case "EXCEL 2013", "EXCEL2013"
                 eList = Process.GetProcessesByName("EXCEL")
@@ -557,7 +555,6 @@ Module Module1
                 eList = Process.GetProcessesByName("MSACCESS")
         End Select
         If eList.Length > 0 Then
-            ReDim eListID(eList.Length - 1)
             For i As Integer = 0 To eList.Length - 1
                 eList(i).Kill()
             Next
@@ -567,7 +564,6 @@ Module Module1
     Private Sub WriteDebugLog(ByVal tmpCommand As String)
         Dim strWtire As StreamWriter
 
-        strWtire = Nothing
         strWtire = New StreamWriter(Application.StartupPath & "\tmpDebug.Log", False, System.Text.Encoding.Default)
         strWtire.WriteLine(tmpCommand)
         strWtire.WriteLine("")
