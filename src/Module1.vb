@@ -85,8 +85,8 @@ Module Module1
             Randomize(Second(Now))
             Dim bytKey As Byte = CByte((250 * Rnd()) + 3) '亂數產生3-253做為密碼
             Dim targetFile = files(i).Replace(SrcFolder, "") '要寫入的檔案路徑
-            Dim _T As String = Extension.Substring(0, Extension.Length - 1) & "_"
-            targetFile = TargetFolder & targetFile.Replace("." & Extension, "." & _T) '寫入檔案為原副檔名最後一個字換成底線
+            Dim eExtension As String = Extension.Substring(0, Extension.Length - 1) & "_"
+            targetFile = TargetFolder & targetFile.Replace("." & Extension, "." & eExtension) '寫入檔案為原副檔名最後一個字換成底線
             If File.Exists(targetFile) Then File.Delete(targetFile) '存在則刪除
             Dim Reader As New FileStream(files(i), FileMode.Open, FileAccess.Read)
             Dim FReader As New BinaryReader(Reader)
@@ -142,15 +142,15 @@ Module Module1
             Dim FReader As New BinaryReader(Reader)
             Dim Writer As New FileStream(targetFile, FileMode.CreateNew)
             Dim FWriter As New BinaryWriter(Writer)
-            Dim B As Byte, VByte As Byte, RNB As Byte
+            Dim B As Byte, VByte As Byte, bytKey As Byte
             FReader.BaseStream.Position = 0 '讀取檔的第一個byte
             Try
                 VByte = FReader.ReadByte
-                RNB = FReader.ReadByte '讀取第二個byte資料
-                FWriter.Write(VByte Xor RNB) '第一個byte還原
+                bytKey = FReader.ReadByte '讀取第二個byte資料
+                FWriter.Write(VByte Xor bytKey) '第一個byte還原
                 While True
                     VByte = FReader.ReadByte
-                    B = VByte Xor RNB
+                    B = VByte Xor bytKey
                     FWriter.Write(B)
                 End While
             Catch ex As EndOfStreamException

@@ -31,21 +31,21 @@ Public Class eProcess
     ''' </summary>
     Function set_data(ByVal body As String, ByVal result As String, ByVal id As Integer, ByVal append As Boolean) As Integer
         If append Then
-            Dim data As Integer = 0
+            Dim newid As Integer = 0
             Try
                 ' On an empty table max(id) is DBNull and the conversion throws, so the first item
                 ' gets id 1; later items get the highest id plus one.
-                data = Convert.ToInt32(dt.Compute("max(id)", "")) + 1
+                newid = Convert.ToInt32(dt.Compute("max(id)", "")) + 1
             Catch ex As Exception
-                data = 1
+                newid = 1
             End Try
             Dim p As DataRow = dt.NewRow
-            p.Item("id") = data
+            p.Item("id") = newid
             p.Item("項目") = body
             p.Item("結果") = result
             dt.Rows.Add(p)
             Application.DoEvents()
-            Return data
+            Return newid
         Else
             ' An unknown id changes nothing; updates always return -1.
             Dim s() As DataRow = dt.Select("id=" & id)
